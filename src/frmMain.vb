@@ -141,16 +141,21 @@ Public Class frmMain
     Private FPSThread As New Threading.Thread(AddressOf IncrementFPSCount)
 
     ''' <summary>
-    ''' Runs on FPSThread until the form is disposed, invalidating the panel once per frame
-    ''' interval. Sleep(1) keeps the loop from spinning between checks.
+    ''' Runs on FPSThread until the form is disposed or the panel's handle is gone, handing the
+    ''' panel's Invalidate to the UI thread once per frame interval; the thread itself neither
+    ''' pumps messages nor touches the panel. Sleep(1) keeps the loop from spinning between checks.
     ''' </summary>
     Public Sub IncrementFPSCount()
-        Do Until Me.IsDisposed
-            Application.DoEvents()
+        Do Until Me.IsDisposed OrElse Not pnlDisplay.IsHandleCreated
             CTicks = Stopwatch.GetTimestamp
             If (CTicks >= PTicks + FPSInterval) Then
                 PTicks = Stopwatch.GetTimestamp
-                pnlDisplay.Invalidate()
+                Try
+                    pnlDisplay.BeginInvoke(New MethodInvoker(AddressOf pnlDisplay.Invalidate))
+                Catch ex As InvalidOperationException
+                    ' The handle went away between the loop's check and this call.
+                    Exit Do
+                End Try
             End If
             Threading.Thread.Sleep(1)
         Loop
@@ -879,7 +884,6 @@ Public Class frmMain
         Dim pBrush As System.Drawing.Brush = Nothing
 
         Dim g As Graphics = e.Graphics
-        pnlDisplay.Invalidate()
 
         If MDIMainWindow.GraphicLevel = 2 Then
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
