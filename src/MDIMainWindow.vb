@@ -17,6 +17,9 @@ Public Class MDIMainWindow
     Private LoadedImages As String = Nothing
 
     Private Sub MDIMainWindow_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        GraphicLevel = DBRead(SystemFolder & "Settings.ini", "Graphics", "GraphicLevel", "1")
+        ExportGraphicLevel = DBRead(SystemFolder & "Settings.ini", "Graphics", "ExportGraphicLevel", "1")
+
         ToolDockForm.TopLevel = False
         ToolDockForm.Dock = DockStyle.Right
         Controls.Add(ToolDockForm)
