@@ -1266,7 +1266,7 @@ Public Class frmMain
         DragY = 0
     End Sub
 
-    Private Sub pnlDisplay_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseWheel
+    Private Sub pnlDisplay_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseWheel, Me.MouseWheel
         ' Wheel down steps forward through the toolbox and wheel up steps back, wrapping the same
         ' way as the period and comma keys.
         If e.Delta < 0 Then 'mouse wheel down

@@ -18,9 +18,9 @@ Public Class ToolboxTests
         RunOnNewMap(Sub(main, map)
                         Raise(main.ToolDockForm.pnlImages.Controls(7), "OnClick", EventArgs.Empty)
                         Assert.Equal(7, map.ToolDockInteger)
-                        Raise(map.pnlDisplay, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120))
+                        Raise(map, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120))
                         Assert.Equal(8, main.ToolDockForm.selectedIndex)
-                        Raise(map.pnlDisplay, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, 120))
+                        Raise(map, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, 120))
                         Assert.Equal(7, main.ToolDockForm.selectedIndex)
 
                         Press(map, Keys.D3 Or Keys.Shift, Keys.D1)
