@@ -1269,6 +1269,8 @@ Public Class frmMain
     Private Sub pnlDisplay_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseWheel, Me.MouseWheel
         ' Wheel down steps forward through the toolbox and wheel up steps back, wrapping the same
         ' way as the period and comma keys.
+        ' Marked handled so that Windows does not pass a turn over the panel on to the form as well.
+        If TypeOf e Is HandledMouseEventArgs Then CType(e, HandledMouseEventArgs).Handled = True
         If e.Delta < 0 Then 'mouse wheel down
             'go down the toolbox and cycle through the images, from 1 to end
             If ToolDockInteger = (MDIMainWindow.ToolDockForm.imageAmount - 1) Then
