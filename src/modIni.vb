@@ -62,7 +62,7 @@ Module modIni
 
     Public Function DBReadAll(ByVal PathToFile As String) As String
         SyncLock RandomObject
-            Dim Line As String = Nothing, Section As String = Nothing
+            Dim Line As String = Nothing, Section As String = ""
             Dim Reader As FileStream
             Dim stream As StreamReader
 
@@ -81,8 +81,8 @@ Module modIni
             stream = Nothing
             Reader.Close()
             Reader = Nothing
-            ' Drops the trailing separator, so "A|B|" becomes "A|B".
-            Section = Section.Substring(0, Section.Length - 1)
+            ' Drops the trailing separator, so "A|B|" becomes "A|B"; a file with no section gives "".
+            If Section <> "" Then Section = Section.Substring(0, Section.Length - 1)
             Return Section
         End SyncLock
     End Function

@@ -12,6 +12,12 @@ Public Class FPSCounterTests
         counter.CalculateFPS()
         Assert.Equal(5, counter.FPS)
         Assert.Equal(0, counter.count)
+
+        ' Just before TickCount wraps, start + 1000 is past Integer.MaxValue.
+        counter.start = Integer.MaxValue
+        counter.count = 3
+        counter.CalculateFPS()
+        Assert.Equal(3, counter.FPS)
     End Sub
 
 End Class

@@ -34,6 +34,8 @@ Public Class IniTests
 
     <Fact>
     Public Sub DeletingASectionLeavesTheOthersListed()
+        IO.File.WriteAllText(File, "")
+        Assert.Equal("", DBReadAll(File))
         For Each section In {"A", "Gone", "B"}
             DBWrite(File, section, "Key", section)
         Next

@@ -10,12 +10,13 @@ Public Class clsFPSCounter
 
     ''' <summary>
     ''' Call this once per frame. Once 1000 ms of TickCount have passed, the frames counted so far
-    ''' become gFPS and counting restarts.
+    ''' become gFPS and counting restarts. The time passed is taken modulo 2^32, so it stays right
+    ''' when TickCount wraps after about 25 days.
     ''' </summary>
     Public Sub CalculateFPS()
         curr = Environment.TickCount
 
-        If start + 1000 <= curr Then
+        If ((CLng(curr) - start) And &HFFFFFFFFL) >= 1000 Then
             start = Environment.TickCount
             gFPS = count
             count = 0
