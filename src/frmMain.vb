@@ -913,6 +913,8 @@ Public Class frmMain
             ' IImage -1, which is not a valid image index.
             If i.LLine <> 0 Then
                 'line layer
+                ' pPen holds the cursor's inner ring, so it gets its colour back once the line is drawn.
+                Dim ringPen As System.Drawing.Pen = pPen
 
                 If i.Aurora = 0 Then
                     pPen = System.Drawing.Pens.Red
@@ -957,6 +959,7 @@ Public Class frmMain
                 ElseIf i.LLine = 10 Then
                     g.DrawLine(pPen, i.X + ScrollX - 3, i.Y + ScrollY + 8, i.X + ScrollX + 8, i.Y + ScrollY + 19)
                 End If
+                pPen = ringPen
             ElseIf i.Message <> Nothing Then
                 'text
 
@@ -982,7 +985,9 @@ Public Class frmMain
                     pBrush = System.Drawing.Brushes.White
                 End If
 
-                g.DrawString(i.Message, New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte)), pBrush, New Point(i.X + ScrollX, i.Y + ScrollY))
+                Using labelFont As New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                    g.DrawString(i.Message, labelFont, pBrush, New Point(i.X + ScrollX, i.Y + ScrollY))
+                End Using
 
                 ' cur marks a label under the cursor, which changes the cursor colour below.
                 If i.X + ScrollX = X + ScrollX And i.Y + ScrollY = Y + ScrollY Then cur = True
@@ -1341,7 +1346,8 @@ Public Class frmMain
     ''' Exports one level (OneFloor, the current one) or every level into a single image named
     ''' FileDirectory &amp; FileName &amp; FileExtention. Each level is first rendered to that name
     ''' and renamed with its index appended. The pieces are then stacked under a 1 by 1 seed image
-    ''' and the numbered files deleted. Always returns True.
+    ''' and the numbered files deleted. Returns True, or throws when a level fails to render or
+    ''' save.
     ''' </summary>
     Public Function RenderBitmapAmount(ByVal FileName As String, ByVal FileExtention As String, ByVal FileDirectory As String, ByVal OneFloor As Boolean) As Boolean
         'gets the maplist for the extract loop
@@ -1373,7 +1379,9 @@ Public Class frmMain
         ' The 1 by 1 seed at the final name gives the stacking loop an image to append to; it adds
         ' one row at the top.
         bmpMain = New Bitmap(1, 1) 'Creates the Image array itself.
-        imgMain = Image.FromHbitmap(bmpMain.GetHbitmap())
+        Dim hMain As IntPtr = bmpMain.GetHbitmap()
+        imgMain = Image.FromHbitmap(hMain)
+        DeleteObject(hMain)
         If FileExtention = ".png" Then
             imgMain.Save(FileDirectory & FileName & FileExtention, System.Drawing.Imaging.ImageFormat.Png)
         ElseIf FileExtention = ".jpg" Then
@@ -1468,7 +1476,7 @@ Public Class frmMain
 
     ''' <summary>
     ''' Renders one level to FileName on black, sized to its items plus a margin. Returns False for
-    ''' an empty level or when any step throws, so the caller cannot tell the two apart.
+    ''' an empty level or a level index past the last; any other failure goes on to the caller.
     ''' </summary>
     Public Function RenderBitmap(ByVal FileName As String, ByVal FileExtention As String, ByVal level As Integer) As Boolean
         Try
@@ -1522,7 +1530,9 @@ Public Class frmMain
 
             'create the blank image
             Dim bmp2 As New Bitmap(Largest_X, Largest_Y)
-            Dim irq As Image = Image.FromHbitmap(bmp2.GetHbitmap)
+            Dim hBlank As IntPtr = bmp2.GetHbitmap
+            Dim irq As Image = Image.FromHbitmap(hBlank)
+            DeleteObject(hBlank)
             Dim Canvas As Graphics = Graphics.FromImage(irq)
 
             'sets up the image layout of the tileset
@@ -1624,7 +1634,9 @@ Public Class frmMain
                         pBrush = System.Drawing.Brushes.White
                     End If
 
-                    Canvas.DrawString(i.Message, New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte)), pBrush, New Point(i.X - Smallest_X, i.Y - Smallest_Y))
+                    Using labelFont As New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                        Canvas.DrawString(i.Message, labelFont, pBrush, New Point(i.X - Smallest_X, i.Y - Smallest_Y))
+                    End Using
                 Else
                     ' Items are placed relative to the margin-adjusted minimum rather than the
                     ' scroll offset.
@@ -1732,7 +1744,7 @@ Public Class frmMain
             bmp2 = Nothing
 
             Return True
-        Catch
+        Catch ex As IndexOutOfRangeException
             Return False
         End Try
     End Function

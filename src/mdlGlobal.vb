@@ -6,6 +6,10 @@ Module mdlGlobal
     ''' </summary>
     Public Const WM_SETREDRAW As Integer = &HB
     Public Declare Auto Function SendMessage Lib "User32" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
+    ''' <summary>
+    ''' Frees the handle that Bitmap.GetHbitmap returns; Image.FromHbitmap copies it first.
+    ''' </summary>
+    Public Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
 
     'Folders
     Public Version As String = "1.10"
