@@ -4,7 +4,7 @@ Module modIni
     ''' One lock shared by every INI helper, so reads and writes from different threads never
     ''' interleave.
     ''' </summary>
-    Private RandomObject = New Object
+    Private IniLock = New Object
     Private Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     ' Key and value go as plain pointers: DBDelete passes Nothing, which Mono's default VB string
     ' marshalling cannot copy back.
@@ -18,7 +18,7 @@ Module modIni
     Private Declare Function FlushPrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As Int32, ByVal lpKeyName As Int32, ByVal lpString As Int32, ByVal lpFileName As String) As Int32
 
     Public Function DBRead(ByVal PathToFile As String, ByVal Section As String, ByVal Key As String, ByVal Defaulted As String) As String
-        SyncLock RandomObject
+        SyncLock IniLock
             Dim temp As String = ""
             Dim size As Integer
 
@@ -36,32 +36,30 @@ Module modIni
     End Function
 
     Public Sub DBWrite(ByVal PathToFile As String, ByVal Section As String, ByVal Key As String, ByVal Value As String)
-        SyncLock RandomObject
+        SyncLock IniLock
             WritePrivateProfileString(Section, Key, Value, PathToFile)
             FlushPrivateProfileString(0, 0, 0, PathToFile)
         End SyncLock
     End Sub
 
     Public Sub DBWriteBlank(ByVal PathToFile As String, ByVal Section As String, ByVal Key As String)
-        SyncLock RandomObject
-            Dim temp As String = ""
+        SyncLock IniLock
             ' Leaves the key in the section with an empty value instead of removing it.
-            WritePrivateProfileString(Section, Key, temp, PathToFile)
+            WritePrivateProfileString(Section, Key, "", PathToFile)
             FlushPrivateProfileString(0, 0, 0, PathToFile)
         End SyncLock
     End Sub
 
     Public Sub DBDelete(ByVal PathToFile As String, ByVal Section As String)
-        SyncLock RandomObject
-            Dim temp As String = Nothing
+        SyncLock IniLock
             ' A null key removes the whole section with all of its keys.
-            WritePrivateProfileString(Section, temp, temp, PathToFile)
+            WritePrivateProfileString(Section, Nothing, Nothing, PathToFile)
             FlushPrivateProfileString(0, 0, 0, PathToFile)
         End SyncLock
     End Sub
 
     Public Function DBReadAll(ByVal PathToFile As String) As String
-        SyncLock RandomObject
+        SyncLock IniLock
             Dim Line As String = Nothing, Section As String = ""
             Dim Reader As FileStream
             Dim stream As StreamReader

@@ -1,5 +1,3 @@
-Imports System.Runtime.CompilerServices
-
 Namespace Game.Util
 Public Class clsFPSCounter
 
