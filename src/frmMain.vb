@@ -138,14 +138,14 @@ Public Class frmMain
     Private FPSLimiter As New Stopwatch
     Private CTicks As Long
     Private PTicks As Long
-    Private FPSThread As New Threading.Thread(AddressOf IncrementFPSCount)
+    Private FPSThread As New Threading.Thread(AddressOf RepaintLoop)
 
     ''' <summary>
     ''' Runs on FPSThread until the form is disposed or the panel's handle is gone, handing the
     ''' panel's Invalidate to the UI thread once per frame interval; the thread itself neither
     ''' pumps messages nor touches the panel. Sleep(1) keeps the loop from spinning between checks.
     ''' </summary>
-    Public Sub IncrementFPSCount()
+    Public Sub RepaintLoop()
         Do Until Me.IsDisposed OrElse Not pnlDisplay.IsHandleCreated
             CTicks = Stopwatch.GetTimestamp
             If (CTicks >= PTicks + FPSInterval) Then
@@ -416,13 +416,13 @@ Public Class frmMain
 
                 ' D records that IImage carries a +100 offset. Flipping adds or removes the offset
                 ' together with the flag so the two never disagree.
-                If imgBuffer.D = 0 Then
+                If imgBuffer.D = False Then
 
                     imgBuffer.ImageChange((imgBuffer.IImage + 100))
-                    imgBuffer.DownUp(1)
+                    imgBuffer.DownUp(True)
                 Else
                     imgBuffer.ImageChange((imgBuffer.IImage - 100))
-                    imgBuffer.DownUp(0)
+                    imgBuffer.DownUp(False)
                 End If
 
                 MapList(cLevel)(pos) = imgBuffer
@@ -445,7 +445,7 @@ Public Class frmMain
                 ' A new line item starts at shape 1. On an existing line each press advances the
                 ' shape, and stepping past 10 removes the item. A tile (LLine 0) is left
                 ' unchanged.
-                MapList(cLevel).Add(New ImageBuffer(X, Y, -1, Nothing, 0, 0, 0, 0, 0, -1, 8, 0, 0, 0, 0, 1))
+                MapList(cLevel).Add(New ImageBuffer(X, Y, -1, Nothing, False, 0, 0, 0, 0, -1, 8, 0, 0, 0, 0, 1))
             ElseIf tmp.X <> 0 And tmp.Y <> 0 Then
                 Dim pos = MapList(cLevel).IndexOf(tmp)
                 imgBuffer = MapList(cLevel)(pos)
@@ -540,9 +540,9 @@ Public Class frmMain
                 End If
             End If
         ElseIf (e.KeyCode >= Keys.D0 And e.KeyCode <= Keys.D9) Then
-            ' Keys.D0 is 48, so this yields the digit 0 to 9 as the KeyNum slot. Shift stores the
-            ' current toolbox selection in the slot; a plain digit recalls it.
-            Dim num As Integer = e.KeyCode - 48
+            ' This yields the digit 0 to 9 as the KeyNum slot. Shift stores the current toolbox
+            ' selection in the slot; a plain digit recalls it.
+            Dim num As Integer = e.KeyCode - Keys.D0
 
             If e.Shift Then
                 KeyNum(num) = MDIMainWindow.ToolDockForm.selectedIndex
@@ -570,7 +570,7 @@ Public Class frmMain
                 Dim pos = MapList(cLevel).IndexOf(tmp)
                 imgBuffer = MapList(cLevel)(pos)
 
-                If imgBuffer.D = 0 Then
+                If imgBuffer.D = False Then
                     imgBuffer.ImageChange(MDIMainWindow.ToolDockForm.selectedIndex)
                 Else
                     imgBuffer.ImageChange(MDIMainWindow.ToolDockForm.selectedIndex + 100)
@@ -877,7 +877,7 @@ Public Class frmMain
     ''' neighbouring tile drawn later never covers a connector. ScrollX and ScrollY are added inside
     ''' the zoom transform, so screen position = (X + ScrollX) * ScaleZoom.
     ''' </summary>
-    Private Sub frmMain_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlDisplay.Paint
+    Private Sub pnlDisplay_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlDisplay.Paint
         'sets up the image layout of the tileset
         Dim cur As Boolean = False
         Dim pPen As System.Drawing.Pen = Nothing
@@ -985,7 +985,7 @@ Public Class frmMain
                     pBrush = System.Drawing.Brushes.White
                 End If
 
-                Using labelFont As New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                Using labelFont As New Font("Tahoma", i.FontSize, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                     g.DrawString(i.Message, labelFont, pBrush, New Point(i.X + ScrollX, i.Y + ScrollY))
                 End Using
 
@@ -1186,21 +1186,17 @@ Public Class frmMain
     ''' </summary>
     Private Sub pnlDisplay_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseClick
         If (e.Button = Windows.Forms.MouseButtons.Left) Then
-            ' ey comes from e.X and feeds X; ex comes from e.Y and feeds Y. Dividing by ScaleZoom
-            ' undoes the zoom, and subtracting 11, half a cell, centres the rounding on the tile.
-            Dim ey As Integer = CInt(e.X / ScaleZoom - 11)
-            Dim ex As Integer = CInt(e.Y / ScaleZoom - 11)
-            ' The expression reduces to (ey - ScrollX) / 22, rounded on assignment to Integer. For
-            ' example, at zoom 1, ScrollX 600 and a click at 700: (689 - 600) / 22 = 4.05, so cell
-            ' 4 and X = 89.
-            Dim ret As Integer = ((ey - (((wWidth / 2) - 22) + (ScrollX - ((wWidth / 2) - 22))))) / 22
-
-            ret = Convert.ToInt32(Math.Round(ret, 0))
+            ' Dividing by ScaleZoom undoes the zoom, and subtracting 11, half a cell, centres the
+            ' rounding on the tile.
+            Dim pointX As Integer = CInt(e.X / ScaleZoom - 11)
+            Dim pointY As Integer = CInt(e.Y / ScaleZoom - 11)
+            ' The expression reduces to (pointX - ScrollX) / 22, rounded on assignment to Integer.
+            ' For example, at zoom 1, ScrollX 600 and a click at 700: (689 - 600) / 22 = 4.05, so
+            ' cell 4 and X = 89.
+            Dim ret As Integer = ((pointX - (((wWidth / 2) - 22) + (ScrollX - ((wWidth / 2) - 22))))) / 22
 
             X = (ret * 22) + 1
-            ret = ((ex - (((wHeight / 2) - 22) + (ScrollY - ((wHeight / 2) - 22))))) / 22
-
-            ret = Convert.ToInt32(Math.Round(ret, 0))
+            ret = ((pointY - (((wHeight / 2) - 22) + (ScrollY - ((wHeight / 2) - 22))))) / 22
 
             Y = (ret * 22) + 1
         ElseIf e.Button = Windows.Forms.MouseButtons.Middle Then
@@ -1218,7 +1214,7 @@ Public Class frmMain
                 Dim pos = MapList(cLevel).IndexOf(tmp)
                 temp = MapList(cLevel)(pos)
 
-                If temp.D = 0 Then
+                If temp.D = False Then
                     temp.ImageChange(MDIMainWindow.ToolDockForm.selectedIndex)
                 Else
                     temp.ImageChange(MDIMainWindow.ToolDockForm.selectedIndex + 100)
@@ -1233,7 +1229,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseMove
+    Private Sub pnlDisplay_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseMove
         If (e.Button = Windows.Forms.MouseButtons.Right) Then
             ' DragX and DragY both 0 means no drag has started. MouseUp resets them so the next
             ' right-drag starts from its own first point instead of jumping.
@@ -1251,22 +1247,18 @@ Public Class frmMain
             DragY = e.Y
         ElseIf (e.Button = Windows.Forms.MouseButtons.Left) Then
             ' Same cell mapping as a left click, so a left drag moves the cursor continuously.
-            Dim ey As Integer = CInt(e.X / ScaleZoom - 11)
-            Dim ex As Integer = CInt(e.Y / ScaleZoom - 11)
-            Dim ret As Integer = ((ey - (((wWidth / 2) - 22) + (ScrollX - ((wWidth / 2) - 22))))) / 22
-
-            ret = Convert.ToInt32(Math.Round(ret, 0))
+            Dim pointX As Integer = CInt(e.X / ScaleZoom - 11)
+            Dim pointY As Integer = CInt(e.Y / ScaleZoom - 11)
+            Dim ret As Integer = ((pointX - (((wWidth / 2) - 22) + (ScrollX - ((wWidth / 2) - 22))))) / 22
 
             X = (ret * 22) + 1
-            ret = ((ex - (((wHeight / 2) - 22) + (ScrollY - ((wHeight / 2) - 22))))) / 22
-
-            ret = Convert.ToInt32(Math.Round(ret, 0))
+            ret = ((pointY - (((wHeight / 2) - 22) + (ScrollY - ((wHeight / 2) - 22))))) / 22
 
             Y = (ret * 22) + 1
         End If
     End Sub
 
-    Private Sub frmMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseUp
+    Private Sub pnlDisplay_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlDisplay.MouseUp
         DragX = 0
         DragY = 0
     End Sub
@@ -1490,27 +1482,27 @@ Public Class frmMain
             If MapList(level).Count = 0 Then Return False
 
             'reposition the images
-            For Each lol As ImageBuffer In MapList(level)
-                If lol.Message <> Nothing Then
+            For Each item As ImageBuffer In MapList(level)
+                If item.Message <> Nothing Then
                     ' 0 serves as "unset" here, which works because stored coordinates are never
                     ' 0.
-                    If Smallest_X = 0 Or lol.X < Smallest_X Then Smallest_X = lol.X
-                    If Smallest_Y = 0 Or lol.Y < Smallest_Y Then Smallest_Y = lol.Y
-                    Dim TextT As New Label
-                    TextT.Font = New Font("Tahoma", 8.25, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
-                    TextT.Text = lol.Message
+                    If Smallest_X = 0 Or item.X < Smallest_X Then Smallest_X = item.X
+                    If Smallest_Y = 0 Or item.Y < Smallest_Y Then Smallest_Y = item.Y
+                    Dim textLabel As New Label
+                    textLabel.Font = New Font("Tahoma", 8.25, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                    textLabel.Text = item.Message
                     ' A label's right edge is estimated from a Label's PreferredWidth at
                     ' 8.25-point Tahoma, less one cell.
-                    If Largest_X = 0 Or lol.X + TextT.PreferredWidth - 22 > Largest_X Then
-                        Largest_X = lol.X + TextT.PreferredWidth - 22
-                        TextT = Nothing
+                    If Largest_X = 0 Or item.X + textLabel.PreferredWidth - 22 > Largest_X Then
+                        Largest_X = item.X + textLabel.PreferredWidth - 22
+                        textLabel = Nothing
                     End If
-                    If Largest_Y = 0 Or lol.Y > Largest_Y Then Largest_Y = lol.Y
+                    If Largest_Y = 0 Or item.Y > Largest_Y Then Largest_Y = item.Y
                 Else
-                    If Smallest_X = 0 Or lol.X < Smallest_X Then Smallest_X = lol.X
-                    If Smallest_Y = 0 Or lol.Y < Smallest_Y Then Smallest_Y = lol.Y
-                    If Largest_X = 0 Or lol.X > Largest_X Then Largest_X = lol.X
-                    If Largest_Y = 0 Or lol.Y > Largest_Y Then Largest_Y = lol.Y
+                    If Smallest_X = 0 Or item.X < Smallest_X Then Smallest_X = item.X
+                    If Smallest_Y = 0 Or item.Y < Smallest_Y Then Smallest_Y = item.Y
+                    If Largest_X = 0 Or item.X > Largest_X Then Largest_X = item.X
+                    If Largest_Y = 0 Or item.Y > Largest_Y Then Largest_Y = item.Y
                 End If
             Next
 
@@ -1531,9 +1523,9 @@ Public Class frmMain
             'create the blank image
             Dim bmp2 As New Bitmap(Largest_X, Largest_Y)
             Dim hBlank As IntPtr = bmp2.GetHbitmap
-            Dim irq As Image = Image.FromHbitmap(hBlank)
+            Dim canvasImage As Image = Image.FromHbitmap(hBlank)
             DeleteObject(hBlank)
-            Dim Canvas As Graphics = Graphics.FromImage(irq)
+            Dim Canvas As Graphics = Graphics.FromImage(canvasImage)
 
             'sets up the image layout of the tileset
             Canvas.ScaleTransform(ScaleZoom, ScaleZoom)
@@ -1634,7 +1626,7 @@ Public Class frmMain
                         pBrush = System.Drawing.Brushes.White
                     End If
 
-                    Using labelFont As New Font("Tahoma", CSng(i.FontSize), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                    Using labelFont As New Font("Tahoma", i.FontSize, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                         Canvas.DrawString(i.Message, labelFont, pBrush, New Point(i.X - Smallest_X, i.Y - Smallest_Y))
                     End Using
                 Else
@@ -1725,21 +1717,21 @@ Public Class frmMain
             Next
 
             If FileExtention = ".png" Then
-                irq.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
+                canvasImage.Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
             ElseIf FileExtention = ".jpg" Then
-                irq.Save(FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
+                canvasImage.Save(FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
             ElseIf FileExtention = ".gif" Then
-                irq.Save(FileName, System.Drawing.Imaging.ImageFormat.Gif)
+                canvasImage.Save(FileName, System.Drawing.Imaging.ImageFormat.Gif)
             ElseIf FileExtention = ".bmp" Then
-                irq.Save(FileName, System.Drawing.Imaging.ImageFormat.Bmp)
+                canvasImage.Save(FileName, System.Drawing.Imaging.ImageFormat.Bmp)
             ElseIf FileExtention = ".tif" Then
-                irq.Save(FileName, System.Drawing.Imaging.ImageFormat.Tiff)
+                canvasImage.Save(FileName, System.Drawing.Imaging.ImageFormat.Tiff)
             End If
 
             Canvas.Dispose()
             bmp2.Dispose()
-            irq.Dispose()
-            irq = Nothing
+            canvasImage.Dispose()
+            canvasImage = Nothing
             Canvas = Nothing
             bmp2 = Nothing
 
